@@ -66,7 +66,7 @@ Public Class whois
 	''' the 3-to-15 rule.
 	''' </summary>
 	Function Precheck() As Boolean
-		Domaine = Trim(StrDomain.Text + ext.SelectedItem.Value)
+		Domaine = Trim(StrDomain.Text) + ext.SelectedItem.Value
 		Dim NumDot As Integer
 		Dim DomainSplit() As String
 		Dim ValidChar As String = "."
@@ -141,7 +141,7 @@ Public Class whois
 		Dim DomainSplit() As String
 		NumDot = -1
 		Dim ValidChar As String = "."
-		Domaine = Trim(StrDomain.Text + ext.SelectedItem.Value)
+		Domaine = Trim(StrDomain.Text) + ext.SelectedItem.Value
 		DomainSplit = Domaine.Split(ValidChar.ToCharArray())
 
 		' For two parts, the extension picks the server, and unknown extensions go to the default
@@ -236,6 +236,9 @@ Public Class whois
 		Dim out As String
 		Dim ste As System.Net.Sockets.NetworkStream
 		Dim tcp As New System.Net.Sockets.TcpClient
+		Dim count As Integer
+		Dim chars() As Char
+		Dim dec As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
 
 		'try connect to the server
 		Try
@@ -259,8 +262,9 @@ Public Class whois
 				' ReDim gives a fresh zero-filled buffer on each pass. Once the server closes the
 				' connection, Read writes nothing, buf(0) stays zero and the loop ends.
 				ReDim buf(tcp.ReceiveBufferSize)
-				ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
-				out = System.Text.Encoding.UTF8.GetString(buf)
+				count = ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
+				ReDim chars(dec.GetCharCount(buf, 0, count, count = 0))
+				out = New String(chars, 0, dec.GetChars(buf, 0, count, chars, 0, count = 0))
 				result += System.Web.HttpUtility.HtmlEncode(out).Replace(ChrW(10), "<br>")
 			Loop Until buf(0) = 0
 		Else

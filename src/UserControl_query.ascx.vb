@@ -99,7 +99,7 @@ Public Class query
                 If ListItem.Selected Then
                     ' The extension value is appended as it is, so "abcd" with an item value of
                     ' ".net" is queried as "abcd.net", which has two parts.
-                    Domaine = StrDomain.Text + ListItem.Value
+                    Domaine = Trim(StrDomain.Text) + ListItem.Value
                     ' QueryServer returns True on every path, so IfReg is always appended.
                     If QueryServer() = True Then
                         ifregistered.Text += IfReg
@@ -241,6 +241,9 @@ Public Class query
         Dim out As String
         Dim ste As System.Net.Sockets.NetworkStream
         Dim tcp As New System.Net.Sockets.TcpClient
+        Dim count As Integer
+        Dim chars() As Char
+        Dim dec As System.Text.Decoder = System.Text.Encoding.UTF8.GetDecoder()
 
         'try connect to the server
         Try
@@ -266,8 +269,9 @@ Public Class query
                 ' ReceiveBufferSize. When the server closes the connection, Read fills nothing,
                 ' and buf(0) = 0 ends the loop.
                 ReDim buf(tcp.ReceiveBufferSize)
-                ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
-                out = System.Text.Encoding.UTF8.GetString(buf)
+                count = ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
+                ReDim chars(dec.GetCharCount(buf, 0, count, count = 0))
+                out = New String(chars, 0, dec.GetChars(buf, 0, count, chars, 0, count = 0))
                 result += System.Web.HttpUtility.HtmlEncode(out).Replace(ChrW(10), "<br>")
             Loop Until buf(0) = 0
         Else

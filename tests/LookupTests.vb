@@ -57,6 +57,11 @@ Public Class WhoisTests
 		Assert.Equal("", page.Label("Whois1_resultOutput"))
 		Assert.Null(page.Label("Whois1_showresult"))
 	End Sub
+
+	<Fact>
+	Public Sub Dowhois_decodes_just_the_bytes_read_across_reads()
+		Assert.Equal("域名 welrelin.cn 未注册<br>", WhoisReply.Through(AddressOf New welrelin.whois().Dowhois))
+	End Sub
 End Class
 
 ''' <summary>UserControl_query.ascx (class query): a bare name against every ticked extension.</summary>
@@ -83,5 +88,10 @@ Public Class QueryTests
 		Assert.Contains(">" & message, page.Label("Query1_resultOutput"))
 		Assert.Equal("", page.Label("Query1_ifregistered"))
 		Assert.Null(page.Label("Query1_showit"))
+	End Sub
+
+	<Fact>
+	Public Sub Dowhois_decodes_just_the_bytes_read_across_reads()
+		Assert.Equal("域名 welrelin.cn 未注册<br>", WhoisReply.Through(AddressOf New welrelin.query().Dowhois))
 	End Sub
 End Class

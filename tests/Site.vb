@@ -1,8 +1,11 @@
 Imports System.Diagnostics
 Imports System.IO
+Imports System.Net
 Imports System.Net.Http
+Imports System.Net.Sockets
 Imports System.Text
 Imports System.Text.RegularExpressions
+Imports System.Threading.Tasks
 Imports Xunit
 
 ''' <summary>
@@ -19,6 +22,7 @@ Public Class SiteFixture
 	Public Sub New()
 		Dim root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", ".."))
 		Dim start As New ProcessStartInfo("setsid", Path.Combine(root, "start.sh"))
+		start.UseShellExecute = False
 		start.RedirectStandardOutput = True
 		start.RedirectStandardError = True
 		server = Process.Start(start)
@@ -93,3 +97,38 @@ Public Class Browser
 		Return Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value
 	End Function
 End Class
+
+''' <summary>
+''' A whois server on 127.0.0.1 port 43, where Dowhois connects: it answers one query with a
+''' UTF-8 reply sent in two writes that split its first character, then closes.
+''' </summary>
+Public Module WhoisReply
+	Public Delegate Function Lookup(serveur As String, domaine As String, ByRef result As String) As Boolean
+	Public Const Reply As String = "域名 welrelin.cn 未注册" & vbLf
+
+	''' <summary>Returns what dowhois appends for the reply.</summary>
+	Public Function Through(dowhois As Lookup) As String
+		Dim listener As New TcpListener(IPAddress.Loopback, 43)
+		listener.Start()
+		Try
+			Dim server As Task = Task.Run(
+				Sub()
+					Using client As TcpClient = listener.AcceptTcpClient()
+						Dim stream As NetworkStream = client.GetStream()
+						Dim query(255) As Byte
+						stream.Read(query, 0, query.Length)
+						Dim bytes() As Byte = Encoding.UTF8.GetBytes(Reply)
+						stream.Write(bytes, 0, 1)
+						Threading.Thread.Sleep(300)
+						stream.Write(bytes, 1, bytes.Length - 1)
+					End Using
+				End Sub)
+			Dim result As String = ""
+			Assert.True(dowhois("127.0.0.1", "welrelin.cn", result))
+			server.Wait()
+			Return result
+		Finally
+			listener.Stop()
+		End Try
+	End Function
+End Module
