@@ -67,7 +67,6 @@ Public Class whois
 	''' </summary>
 	Function Precheck() As Boolean
 		Domaine = Trim(StrDomain.Text) + ext.SelectedItem.Value
-		Dim NumDot As Integer
 		Dim DomainSplit() As String
 		Dim ValidChar As String = "."
 		DomainSplit = Domaine.Split(ValidChar.ToCharArray())
@@ -137,9 +136,7 @@ Public Class whois
 		Server = ""
 		Dim Result As String
 		Result = ""
-		Dim NumDot As Integer
 		Dim DomainSplit() As String
-		NumDot = -1
 		Dim ValidChar As String = "."
 		Domaine = Trim(StrDomain.Text) + ext.SelectedItem.Value
 		DomainSplit = Domaine.Split(ValidChar.ToCharArray())

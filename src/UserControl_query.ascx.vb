@@ -64,7 +64,6 @@ Public Class query
     ''' and "abc.com" each fail one other check.
     ''' </summary>
     Function Precheck() As Boolean
-        Dim NumDot As Integer
         Dim DomainSplit() As String
         Dim ValidChar As String = "."
         DomainSplit = Trim(StrDomain.Text).Split(ValidChar.ToCharArray())
@@ -139,9 +138,7 @@ Public Class query
         Server = ""
         Dim Result As String
         Result = ""
-        Dim NumDot As Integer
         Dim DomainSplit() As String
-        NumDot = -1
         Dim ValidChar As String = "."
         DomainSplit = Domaine.Split(ValidChar.ToCharArray())
 
