@@ -82,7 +82,7 @@ Public Class whois
 			resultOutput.Text = "<font color='#ff0000'>域名输入不合法</font>"
 			Precheck = False
 		End If
-		If DomainSplit(0).ToString = "www" Then
+		If DomainSplit(0) = "www" Then
 			resultOutput.Text = "<font color='#ff0000'>域名前不要加 www </font>"
 			Precheck = False
 		End If
@@ -259,7 +259,7 @@ Public Class whois
 				' ReDim gives a fresh zero-filled buffer on each pass. Once the server closes the
 				' connection, Read writes nothing, buf(0) stays zero and the loop ends.
 				ReDim buf(tcp.ReceiveBufferSize)
-				count = ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
+				count = ste.Read(buf, 0, tcp.ReceiveBufferSize)
 				ReDim chars(dec.GetCharCount(buf, 0, count, count = 0))
 				out = New String(chars, 0, dec.GetChars(buf, 0, count, chars, 0, count = 0))
 				result += System.Web.HttpUtility.HtmlEncode(out).Replace(ChrW(10), "<br>")

@@ -79,7 +79,7 @@ Public Class query
             resultOutput.Text = "<font color='#ff0000'>域名输入不合法</font>"
             Precheck = False
         End If
-        If DomainSplit(0).ToString = "www" Then
+        If DomainSplit(0) = "www" Then
             resultOutput.Text = "<font color='#ff0000'>域名前不要加 www </font>"
             Precheck = False
         End If
@@ -266,7 +266,7 @@ Public Class query
                 ' ReceiveBufferSize. When the server closes the connection, Read fills nothing,
                 ' and buf(0) = 0 ends the loop.
                 ReDim buf(tcp.ReceiveBufferSize)
-                count = ste.Read(buf, 0, CInt(tcp.ReceiveBufferSize))
+                count = ste.Read(buf, 0, tcp.ReceiveBufferSize)
                 ReDim chars(dec.GetCharCount(buf, 0, count, count = 0))
                 out = New String(chars, 0, dec.GetChars(buf, 0, count, chars, 0, count = 0))
                 result += System.Web.HttpUtility.HtmlEncode(out).Replace(ChrW(10), "<br>")
