@@ -246,7 +246,7 @@ Public Class whois
 		End Try
 		ste = tcp.GetStream()
 		If ste.CanWrite = True Then
-			buf = System.Text.Encoding.UTF8.GetBytes(domaine + ChrW(13) + ChrW(10))
+			buf = System.Text.Encoding.UTF8.GetBytes(domaine + vbCrLf)
 			ste.Write(buf, 0, buf.Length)
 		Else
 			tcp.Close()
@@ -262,7 +262,7 @@ Public Class whois
 				count = ste.Read(buf, 0, tcp.ReceiveBufferSize)
 				ReDim chars(dec.GetCharCount(buf, 0, count, count = 0))
 				out = New String(chars, 0, dec.GetChars(buf, 0, count, chars, 0, count = 0))
-				result += System.Web.HttpUtility.HtmlEncode(out).Replace(ChrW(10), "<br>")
+				result += System.Web.HttpUtility.HtmlEncode(out).Replace(vbLf, "<br>")
 			Loop Until buf(0) = 0
 		Else
 			tcp.Close()
